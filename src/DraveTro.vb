@@ -347,10 +347,10 @@ Public Class DraveTro
             hashCollectionTo.Add("FromStore", Print_StoreCode)
             hashCollectionTo.Add("ToSeries", Print_TransactionSeries)
             hashCollectionTo.Add("Mode", 1)
-            ' The rows are numbered through Tables(0), but the bindings below look up table
-            ' ProductDetail in dsT. Both must be the same table or the numbers and totals will not
-            ' match the printed lines.
+            ' The rows are numbered through Tables(0), and the bindings below look up table
+            ' ProductDetail in dsT, so the filled table is named ProductDetail.
             Fennoren.Web.Help.Helper.GetResult(Con, hashCollectionTo, "ssp_TransferCopyDetail4CNPrint", True, Nothing, dsT, Nothing, Nothing)
+            dsT.Tables(0).TableName = "ProductDetail"
 
             str4Err = "50"
 

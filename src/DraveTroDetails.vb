@@ -85,8 +85,8 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             phNotForBillDetails.Add("gNumber", Print_TransactionNumber)
             phNotForBillDetails.Add("gSeries", Print_TransactionSeries)
             phNotForBillDetails.Add("SCode", Print_StoreCode)
-            ' FSCode comes from Print_ToStoreCode, which only the FromStoreCode property sets.
-            ' Callers must set it on this class, because ITIPrint does not expose it.
+            ' FSCode comes from Print_ToStoreCode, which the FromStoreCode property sets; it
+            ' implements ITIPrint.ToStoreCode.
             phNotForBillDetails.Add("FSCode", Print_ToStoreCode)
 
             RtnResult = "D5"
@@ -356,10 +356,10 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
     End Property
 
     ''' <summary>
-    ''' This property is not part of ITIPrint. It feeds both the FSCode parameter and the second
-    ''' store lookup.
+    ''' This property implements ITIPrint.ToStoreCode. It feeds both the FSCode parameter and the
+    ''' second store lookup.
     ''' </summary>
-    Property FromStoreCode() As Integer
+    Property FromStoreCode() As Integer Implements Shopaid.Interfaces.ITIPrint.ToStoreCode
         Get
             Return Print_ToStoreCode
         End Get

@@ -17,7 +17,7 @@ Partial Public Class ShowDraveTro
                 .TransactionDate = CDate("2017-03-06 00:00:00.000")
                 .TransactionNumber = 25
                 .TransactionSeries = "TI"
-                .FromStoreCode = 1
+                .ToStoreCode = 1
                 ' CType throws if CreatePrint returns anything other than an XtraReport; the Catch
                 ' below then takes over and the viewer's report is never assigned on this load.
                 Me.rptViewer.Report = CType(.CreatePrint, DevExpress.XtraReports.UI.XtraReport)
