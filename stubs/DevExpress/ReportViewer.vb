@@ -23,11 +23,11 @@ Namespace Web
 
         Private Shared Sub Draw(report As XtraReport, writer As HtmlTextWriter)
             For Each band In report.Bands
-                If TypeOf band Is DetailBand AndAlso TypeOf report.DataSource Is DataSet Then
+                If TypeOf band Is DetailBand Then
                     For Each row As DataRow In CType(report.DataSource, DataSet).Tables(report.DataMember).Rows
                         DrawLine(band, row, writer)
                     Next
-                ElseIf Not TypeOf band Is DetailBand Then
+                Else
                     DrawLine(band, Nothing, writer)
                 End If
             Next

@@ -50,12 +50,10 @@ Namespace UI
     ''' </summary>
     Public Class XRBinding
         Public ReadOnly Property PropertyName As String
-        Public ReadOnly Property DataSource As Object
         Public ReadOnly Property DataMember As String
 
-        Public Sub New(propertyName As String, dataSource As Object, dataMember As String)
+        Public Sub New(propertyName As String, dataMember As String)
             Me.PropertyName = propertyName
-            Me.DataSource = dataSource
             Me.DataMember = dataMember
         End Sub
     End Class
@@ -64,7 +62,7 @@ Namespace UI
         Inherits List(Of XRBinding)
 
         Public Overloads Function Add(propertyName As String, dataSource As Object, dataMember As String) As XRBinding
-            Dim binding As New XRBinding(propertyName, dataSource, dataMember)
+            Dim binding As New XRBinding(propertyName, dataMember)
             Add(binding)
             Return binding
         End Function
