@@ -409,6 +409,10 @@ Public Class DraveTro
             Return cNTINCrnPHdr
         Catch ex As Exception
             Throw New ApplicationException("Error At: " + str4Err + "  Error : " + ex.Message)
+        Finally
+            If Not Con Is Nothing Then
+                Con.Close()
+            End If
         End Try
 
     End Function

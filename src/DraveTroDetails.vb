@@ -56,8 +56,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             ' a marker before any new step.
             RtnResult = "D1"
 
-            ' The connection is only opened when it is not already open. CreatePrint never
-            ' closes it here; it stays held in the Con field.
+            ' The connection is only opened when it is not already open, and Finally closes it.
             Con = DirectCast(Helper.GetConnection, Common.DbConnection)
             If Con.State <> ConnectionState.Open Then Con.Open()
 
@@ -280,6 +279,10 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             ' Only the message is carried into the new exception, prefixed with the step
             ' marker.
             Throw New ApplicationException("Error At: " & RtnResult & " Error : " & ex.Message)
+        Finally
+            If Not Con Is Nothing Then
+                Con.Close()
+            End If
         End Try
     End Function
 

@@ -24,6 +24,7 @@ Partial Public Class ShowDraveTro
             End With
         Catch ex As Exception
             errMsg = ex.Message
+            Response.Write(Server.HtmlEncode(errMsg))
         End Try
     End Sub
 

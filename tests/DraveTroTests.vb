@@ -48,4 +48,12 @@ Public Class DraveTroTests
         Assert.StartsWith(message, ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub EachPrintGivesBackItsConnectionsAlsoWhenItFails()
+        For i As Integer = 1 To 2
+            Assert.Throws(Of ApplicationException)(Function() SetUp(New DraveTro, number:=26).CreatePrint())
+            SetUp(New DraveTro).CreatePrint()
+        Next
+    End Sub
+
 End Class
