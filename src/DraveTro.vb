@@ -104,9 +104,9 @@ Public Class DraveTro
                 rp.TransactionDate = Print_TransactionDate
                 rp.TransactionNumber = Print_TransactionNumber
                 rp.TransactionSeries = Print_TransactionSeries
-                ' The detail report's FromStoreCode gets the receiving store code, the same value
+                ' The detail report's ToStoreCode gets the receiving store code, the same value
                 ' sent as FSCode to the header procedure.
-                rp.FromStoreCode = Print_ToStoreCode
+                rp.ToStoreCode = Print_ToStoreCode
 
                 reportBase4TI = CType(rp.CreatePrint(), DevExpress.XtraReports.UI.XtraReport)
             Catch ex2 As Exception
@@ -492,10 +492,9 @@ Public Class DraveTro
         End Set
     End Property
     ''' <summary>
-    ''' This property is named FromStoreCode but implements ITIPrint.ToStoreCode and sets
-    ''' Print_ToStoreCode, so callers using either name set the receiving store.
+    ''' The receiving store.
     ''' </summary>
-    Property FromStoreCode() As Integer Implements Shopaid.Interfaces.ITIPrint.ToStoreCode
+    Property ToStoreCode() As Integer Implements Shopaid.Interfaces.ITIPrint.ToStoreCode
         Get
             Return Print_ToStoreCode
         End Get

@@ -84,8 +84,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             phNotForBillDetails.Add("gNumber", Print_TransactionNumber)
             phNotForBillDetails.Add("gSeries", Print_TransactionSeries)
             phNotForBillDetails.Add("SCode", Print_StoreCode)
-            ' FSCode comes from Print_ToStoreCode, which the FromStoreCode property sets; it
-            ' implements ITIPrint.ToStoreCode.
+            ' FSCode comes from Print_ToStoreCode, which the ToStoreCode property sets.
             phNotForBillDetails.Add("FSCode", Print_ToStoreCode)
 
             RtnResult = "D5"
@@ -149,7 +148,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
 
             Dim DetailsXml1 As String
 
-            ' The same procedure is called again for the store set through FromStoreCode. That
+            ' The same procedure is called again for the store set through ToStoreCode. That
             ' store is printed after "Issue To".
             DetailsXml1 = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", Print_ToStoreCode)
 
@@ -359,10 +358,9 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
     End Property
 
     ''' <summary>
-    ''' This property implements ITIPrint.ToStoreCode. It feeds both the FSCode parameter and the
-    ''' second store lookup.
+    ''' The receiving store. It feeds both the FSCode parameter and the second store lookup.
     ''' </summary>
-    Property FromStoreCode() As Integer Implements Shopaid.Interfaces.ITIPrint.ToStoreCode
+    Property ToStoreCode() As Integer Implements Shopaid.Interfaces.ITIPrint.ToStoreCode
         Get
             Return Print_ToStoreCode
         End Get
