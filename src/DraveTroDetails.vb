@@ -57,7 +57,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             RtnResult = "D1"
 
             ' The connection is only opened when it is not already open, and Finally closes it.
-            Con = DirectCast(Helper.GetConnection, Common.DbConnection)
+            Con = Helper.GetConnection
             If Con.State <> ConnectionState.Open Then Con.Open()
 
             RtnResult = "D2"
@@ -211,7 +211,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             Str.Append(vbCrLf)
             Str.Append("Issue From : " & StoreName & ".  Issue To : " & ToStoreName)
 
-            DirectCast(rpt.CellIssueDetails, XRControl).Text = Str.ToString
+            rpt.CellIssueDetails.Text = Str.ToString
 
             RtnResult = "D23"
             Dim ds As New DataSet("ProductDetail")
@@ -244,31 +244,25 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             Next
 
             RtnResult = "D28"
-            Dim CNTextbox As XRControl = CType(rpt.cellSNo, XRControl)
             ' The binding paths must match the element names in the item XML. A name that does
             ' not match leaves the column empty or fails when the report binds.
-            CNTextbox.DataBindings.Add("Text", ds, "ProductDetail.SNo")
+            rpt.cellSNo.DataBindings.Add("Text", ds, "ProductDetail.SNo")
 
-            Dim CMPRTextbox As XRControl = CType(rpt.cellCompName, XRControl)
-            CMPRTextbox.DataBindings.Add("Text", ds, "ProductDetail.CompanyName")
+            rpt.cellCompName.DataBindings.Add("Text", ds, "ProductDetail.CompanyName")
 
-            Dim MNTextbox As XRControl = CType(rpt.cellMName, XRControl)
-            MNTextbox.DataBindings.Add("Text", ds, "ProductDetail.ProductName")
+            rpt.cellMName.DataBindings.Add("Text", ds, "ProductDetail.ProductName")
 
-            Dim BCTextbox As XRControl = CType(rpt.CellBarCode, XRControl)
-            BCTextbox.DataBindings.Add("Text", ds, "ProductDetail.BatchDescription")
+            rpt.CellBarCode.DataBindings.Add("Text", ds, "ProductDetail.BatchDescription")
 
-            Dim IPTextbox As XRControl = CType(rpt.cellPRate, XRControl)
-            IPTextbox.DataBindings.Add("Text", ds, "ProductDetail.ItemCost")
+            rpt.cellPRate.DataBindings.Add("Text", ds, "ProductDetail.ItemCost")
 
-            Dim MRPbox As XRControl = CType(rpt.cellMRP, XRControl)
-            MRPbox.DataBindings.Add("Text", ds, "ProductDetail.MRP")
+            rpt.cellMRP.DataBindings.Add("Text", ds, "ProductDetail.MRP")
 
             RtnResult = "D29"
             ' The "FIXED" format always gives two decimals, e.g. 1234.5 prints as "1234.50".
             ' The totals do not follow the store's Precision parameter.
-            DirectCast(rpt.cellTotalMRP, XRControl).Text = Format(TMRPCost, "FIXED")
-            DirectCast(rpt.cellTotalPRate, XRControl).Text = Format(TItemCost, "FIXED")
+            rpt.cellTotalMRP.Text = Format(TMRPCost, "FIXED")
+            rpt.cellTotalPRate.Text = Format(TItemCost, "FIXED")
 
             RtnResult = "D30"
 
@@ -415,7 +409,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             End If
 
             If TimeDiff = "" Then
-                TimeDiff = CStr(Helper.GetWebConfigValue("TimeDiff"))
+                TimeDiff = Helper.GetWebConfigValue("TimeDiff")
             End If
 
             If TimeDiff = "" Then
@@ -460,18 +454,18 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
 
         Try
 
-            Con = DirectCast(Helper.GetConnection, Common.DbConnection)
+            Con = Helper.GetConnection
             Con.Open()
 
             ' A store code of 0 skips the store lookup and reads the general TimeDiff option
             ' instead.
             If Print_StoreCode <> 0 Then
                 Dim tmp As New Shopaid.Data4Sql.Store("StoreCode=" & Print_StoreCode, Con)
-                GetTimeDiff = CStr(tmp.TimeDiff)
+                GetTimeDiff = tmp.TimeDiff
                 Return GetTimeDiff
             End If
 
-            GetTimeDiff = CStr(Helper.GetOptionValue4ParamKey("TimeDiff", 0, Con, Nothing))
+            GetTimeDiff = Helper.GetOptionValue4ParamKey("TimeDiff", 0, Con, Nothing)
             Return GetTimeDiff
 
         Catch ex As Exception
