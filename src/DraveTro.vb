@@ -46,7 +46,6 @@ Public Class DraveTro
         Dim cityname As String, cstno As String, tinno As String, pincode As String, landline As String
         Dim storename As String, brandname As String, clientname As String
         Dim hashCollectionTo As Hashtable
-        Dim hashCollectionFrom As Hashtable
         Dim reportBase4TI As DevExpress.XtraReports.UI.XtraReport
         Dim addr1 As String, addr2 As String, addr3 As String
 
@@ -57,7 +56,7 @@ Public Class DraveTro
         Dim toAddr1 As String, toAddr2 As String, toAddr3 As String, tostorename As String
         Dim toStoreCityName As String, toStorePincode As String
         Dim toStoreLndLine As String, toStoreTINNumber As String, toStoreCSTNumber As String, toStoreBrandname As String
-        Dim dsPrint As DataSet, precision4qty As String, precision4amt As String
+        Dim precision4qty As String, precision4amt As String
         Dim Count As Integer
         Dim dc As DataColumn
         Dim Totquantity As Double, rowCount As Integer
@@ -84,7 +83,6 @@ Public Class DraveTro
 
             str4Err = "9"
             hashCollectionTo = New Hashtable()
-            hashCollectionFrom = New Hashtable()
             str4Err = "10"
 
             hashCollectionTo.Add("FDate", Print_TransactionDate)
@@ -369,15 +367,11 @@ Public Class DraveTro
                 totAmt += dr4Cur("Amount")
             Next
             str4Err = "51"
-            dsPrint = New DataSet("ProductDetail")
             str4Err = "52"
 
 
             str4Err = "56"
             str4Err = "57"
-            cNTINCrnPHdr.DataSource = dsPrint
-            cNTINCrnPHdr.DataMember = "ProductDetail"
-
             cNTINCrnPHdr.DataSource = dsT
             cNTINCrnPHdr.DataMember = "ProductDetail"
 
@@ -517,8 +511,7 @@ Public Class DraveTro
     ''' </summary>
     Public Shared Function GetDateOnly() As Date
         Try
-            Dim this As UtilPage = New UtilPage()
-            Return this.GetDateTime.Date
+            Return New UtilPage().GetDateTime.Date
         Catch ex As Exception
             Throw ex
         End Try
@@ -533,8 +526,6 @@ Public Class DraveTro
         Dim tmeDiffMins As Double
         Dim tmePrefix As String
         Dim tmeDiffDateTime As Date
-        Dim pCultureInfo4 As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CreateSpecificCulture("fr-FR")
-        Dim dttimefrmt As System.Globalization.DateTimeFormatInfo = pCultureInfo4.DateTimeFormat
 
         Try
             If tmeDiff = "" Then

@@ -25,7 +25,6 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
 
     Function CreatePrint() As Object Implements Shopaid.Interfaces.ITIPrint.CreatePrint
 
-        Dim cls As New DraveTroDetails
         Dim RtnResult As String
         RtnResult = ""
         Dim ClientName As String, strStoreName As String
@@ -139,9 +138,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
 
             RtnResult = "D12"
             ' An empty brand name falls back to the client name.
-            If StoreName <> "" Then
-                StoreName = StoreName
-            Else
+            If StoreName = "" Then
                 StoreName = ClientName
             End If
             RtnResult = "D13"
@@ -180,9 +177,7 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
 
             RtnResult = "D17"
             ' An empty brand name for the second store falls back to its plain store name.
-            If ToStoreName <> "" Then
-                ToStoreName = ToStoreName
-            Else
+            If ToStoreName = "" Then
                 ToStoreName = ToStrName
             End If
 
@@ -393,13 +388,6 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
         Dim TimeDiff As String
         Dim strSign As String
         Dim Dt As DateTime
-        Dim Dt1 As DateTime
-
-        Dim UsCulture As System.Globalization.CultureInfo
-        UsCulture = System.Globalization.CultureInfo.CreateSpecificCulture("fr-FR")
-
-        Dim US_DateTimeFormat As System.Globalization.DateTimeFormatInfo
-        US_DateTimeFormat = UsCulture.DateTimeFormat
 
         Try
             ' TimeDiff is a fresh local, so this check always passes and the store setting is
@@ -425,16 +413,13 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
                 If strSign = "+" Then
                     TimeDiff = Replace(TimeDiff, "+", "")
 
-                    Dt1 = DateAdd(DateInterval.Minute, Val(TimeDiff), Date.Now)
-                    Dt = Dt1
+                    Dt = DateAdd(DateInterval.Minute, Val(TimeDiff), Date.Now)
                 ElseIf strSign = "-" Then
                     TimeDiff = Replace(TimeDiff, "-", "")
-                    Dt1 = DateAdd(DateInterval.Minute, -1 * Val(TimeDiff), Date.Now)
-                    Dt = Dt1
+                    Dt = DateAdd(DateInterval.Minute, -1 * Val(TimeDiff), Date.Now)
                 End If
             Else
-                Dt1 = DateAdd(DateInterval.Minute, Val(TimeDiff), Date.Now)
-                Dt = Dt1
+                Dt = DateAdd(DateInterval.Minute, Val(TimeDiff), Date.Now)
             End If
 
 
