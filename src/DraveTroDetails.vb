@@ -60,14 +60,14 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             If Con.State <> ConnectionState.Open Then Con.Open()
 
             RtnResult = "D2"
-            Dim Str1 As Shopaid.Data4Sql.Store
+            Dim objStore As Shopaid.Data4Sql.Store
 
             ' The Store lookup takes a filter string built from the integer store code.
-            Str1 = New Shopaid.Data4Sql.Store("StoreCode=" & Print_StoreCode, Con)
+            objStore = New Shopaid.Data4Sql.Store("StoreCode=" & Print_StoreCode, Con)
 
             RtnResult = "D3"
             Dim FormatPrecision As String
-            FormatPrecision = Helper.GetPrecision4FormatFnc(Str1.Precision)
+            FormatPrecision = Helper.GetPrecision4FormatFnc(objStore.Precision)
             Dim QtyPrecision As String
             QtyPrecision = Helper.GetPrecision4XtraReportQty(Con, False, Print_StoreCode, False, Nothing, False, Nothing)
 
@@ -445,8 +445,8 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             ' A store code of 0 skips the store lookup and reads the general TimeDiff option
             ' instead.
             If Print_StoreCode <> 0 Then
-                Dim tmp As New Shopaid.Data4Sql.Store("StoreCode=" & Print_StoreCode, Con)
-                GetTimeDiff = tmp.TimeDiff
+                Dim objStore As New Shopaid.Data4Sql.Store("StoreCode=" & Print_StoreCode, Con)
+                GetTimeDiff = objStore.TimeDiff
                 Return GetTimeDiff
             End If
 
