@@ -75,28 +75,28 @@ Public Class DraveTroDetails : Implements Shopaid.Interfaces.ITIPrint
             Dim stcode As Integer = Print_StoreCode
 
             RtnResult = "D4"
-            Dim phNotForBillDetails As New Hashtable
-            Dim phNotForDetail As New Hashtable
+            Dim HeaderParams As New Hashtable
+            Dim DetailParams As New Hashtable
             ' The header parameters use the key FDate and the detail parameters use gDate.
             ' Apart from that the two tables hold the same values.
-            phNotForBillDetails.Add("FDate", Print_TransactionDate)
-            phNotForBillDetails.Add("gNumber", Print_TransactionNumber)
-            phNotForBillDetails.Add("gSeries", Print_TransactionSeries)
-            phNotForBillDetails.Add("SCode", Print_StoreCode)
+            HeaderParams.Add("FDate", Print_TransactionDate)
+            HeaderParams.Add("gNumber", Print_TransactionNumber)
+            HeaderParams.Add("gSeries", Print_TransactionSeries)
+            HeaderParams.Add("SCode", Print_StoreCode)
             ' FSCode comes from Print_ToStoreCode, which the ToStoreCode property sets.
-            phNotForBillDetails.Add("FSCode", Print_ToStoreCode)
+            HeaderParams.Add("FSCode", Print_ToStoreCode)
 
             RtnResult = "D5"
             Dim HeaderXml As String
-            HeaderXml = TIPrintHelper.GetTransferInCopyHeader4Print(Con, phNotForBillDetails)
-            phNotForDetail.Add("gDate", Print_TransactionDate)
-            phNotForDetail.Add("gNumber", Print_TransactionNumber)
-            phNotForDetail.Add("gSeries", Print_TransactionSeries)
-            phNotForDetail.Add("SCode", Print_StoreCode)
-            phNotForDetail.Add("FSCode", Print_ToStoreCode)
+            HeaderXml = TIPrintHelper.GetTransferInCopyHeader4Print(Con, HeaderParams)
+            DetailParams.Add("gDate", Print_TransactionDate)
+            DetailParams.Add("gNumber", Print_TransactionNumber)
+            DetailParams.Add("gSeries", Print_TransactionSeries)
+            DetailParams.Add("SCode", Print_StoreCode)
+            DetailParams.Add("FSCode", Print_ToStoreCode)
             RtnResult = "D6"
             Dim ItemsXml As String
-            ItemsXml = TIPrintHelper.GetTransferInCopyDetail4Print(Con, phNotForDetail, 0, "0.00")
+            ItemsXml = TIPrintHelper.GetTransferInCopyDetail4Print(Con, DetailParams, 0, "0.00")
 
             RtnResult = "D7"
 
